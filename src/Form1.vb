@@ -131,7 +131,7 @@ Partial Public Class Form1
                 pbrPercent.Value = 0
                 version.Addvalue("Versionlist", "Version", myupdate.Find("Versionlist", "Version"))
                 version.Addvalue("Versionlist", "Lastupdate", Date.Now)
-                version.SaveToFile(Application.StartupPath & "\Version.dat")
+                version.SaveToFile(Application.StartupPath & "\version.dat")
                 Application.Exit()
             End If
 
@@ -152,7 +152,7 @@ Partial Public Class Form1
             MsgBox("Cannot continue no valid URI\URL provided.")
             Application.Exit()
         End If
-        If UCase(myinifile.Find("settings", "renameuntildownloaded")) = "YES" Then renameuntildownloaded = True
+        renameuntildownloaded = (UCase(myinifile.Find("settings", "renameuntildownloaded")) = "YES")
         Prefix = myinifile.Find("settings", "prefix")
         Me.Refresh()
         Me.TopMost = True
