@@ -37,9 +37,9 @@ Partial Public Class Form1
             tmpfilename = Filename & Prefix
             filename2 = tmpfilename
             If Rename = True Then tmpfilename = "Downloading_" & tmpfilename
-            LocalFile = New FileStream(tmpfilename, FileMode.Create)
+            LocalFile = New FileStream(Application.StartupPath & "\" & tmpfilename, FileMode.Create)
             Stream = RemoteFile.GetResponse.GetResponseStream
-            pProgress.Maximum = CType(RemoteResponse.ContentLength, Integer)
+            pProgress.Maximum = Math.Max(CType(RemoteResponse.ContentLength, Integer), 0)
             Do
                 BytesRead = Stream.Read(Data, 0, 1000)
                 LocalFile.Write(Data, 0, BytesRead)
@@ -65,6 +65,8 @@ Partial Public Class Form1
                 File.Move(Application.StartupPath & "\" & tmpfilename, Application.StartupPath & "\" & filename2)
             End If
         Catch
+            If Not LocalFile Is Nothing Then LocalFile.Close()
+            If Not RemoteResponse Is Nothing Then RemoteResponse.Close()
             WriteToLog(Application.StartupPath & "\log.txt", "ERRROR " & Err.Description & ", " & Err.Number)
             MsgBox(Err.Description)
 
@@ -90,6 +92,7 @@ Partial Public Class Form1
         Dim i As Integer = 1
         Dim x As Integer
         Dim Y As Integer
+        Dim failed As Boolean = False
 
         Try
 
@@ -101,7 +104,7 @@ Partial Public Class Form1
             If DownloadFile(DownloadURL, pbrPercent, UpdateDatFile, "", False) = True Then
                 myupdate = New Module1.INIFileClass
                 version = New Module1.INIFileClass
-                myupdate.LoadFromFile(UpdateDatFile)
+                myupdate.LoadFromFile(Application.StartupPath & "\" & UpdateDatFile)
                 File.Delete(Application.StartupPath & "\" & UpdateDatFile)
                 Application.DoEvents()
                 version.LoadFromFile(Application.StartupPath & "\version.dat")
@@ -116,16 +119,17 @@ Partial Public Class Form1
                 If (Y - x) > 1 Then
                     While myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)) > ""
                         StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String))) & " ..."
-                        DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)), Prefix, renameuntildownloaded)
+                        If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)), Prefix, renameuntildownloaded) Then failed = True
                         i += 1
                     End While
                 Else
                     While myupdate.Find("UPDATELIST", "FILE" & CType(i, String)) > ""
                         StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE" & CType(i, String))) & " ..."
-                        DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE" & CType(i, String)), Prefix, renameuntildownloaded)
+                        If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE" & CType(i, String)), Prefix, renameuntildownloaded) Then failed = True
                         i += 1
                     End While
                 End If
+                If failed Then Throw New IOException("The update was not completed: a file could not be downloaded.")
                 StatusLabel.Text = "Update Completed Successfully."
                 filesizeLabel.Text = ""
                 pbrPercent.Value = 0
@@ -137,6 +141,8 @@ Partial Public Class Form1
 
         Catch
             WriteToLog(Application.StartupPath & "\log.txt", "ERROR " & Err.Description & ", " & Err.Number)
+            MsgBox(Err.Description)
+            cmdStart.Enabled = True
         End Try
 
     End Sub

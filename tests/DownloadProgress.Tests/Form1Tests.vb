@@ -31,10 +31,15 @@ Public Class Form1Tests
     End Sub
 
     <Theory>
-    <InlineData("YES")>
-    <InlineData("NO")>
-    Public Sub CheckForUpdate_OneVersionBehind_DownloadsTheListAndRecordsTheVersion(ByVal rename As String)
+    <InlineData("YES", False, False)>
+    <InlineData("NO", False, False)>
+    <InlineData("YES", True, False)>
+    <InlineData("YES", False, True)>
+    Public Sub CheckForUpdate_OneVersionBehind_DownloadsTheListAndRecordsTheVersion(ByVal rename As String, ByVal chunked As Boolean, ByVal startedElsewhere As Boolean)
         Using server As New UpdateServer(Settings.Replace("RENAME", rename), "1.0.0")
+            server.Chunked = chunked
+            File.WriteAllText(UpdateServer.Folder & "/a.txt.new", "installed")
+            If startedElsewhere Then Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "elsewhere")).FullName
             server.Files("update.dat") = UpdateList("1.0.1", "FILE1=a.txt" & vbCrLf & "FILE2=b.txt" & vbCrLf & "FILE-UPDATE1=c.txt")
             server.Files("a.txt") = "first"
             server.Files("b.txt") = "second"
@@ -79,20 +84,37 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub CheckForUpdate_MissingOrOutsideFiles_AreReportedAndNotWritten()
+    Public Sub CheckForUpdate_MissingOrOutsideFiles_AreReportedAndKeepTheVersion()
         Dim outside = Path.GetDirectoryName(UpdateServer.Folder) & "/outside.txt.new"
         File.Delete(outside)
         Using server As New UpdateServer(Settings.Replace("RENAME", "YES"), "1.0.0")
             server.Files("update.dat") = UpdateList("1.0.1", "FILE1=gone.txt" & vbCrLf & "FILE2=..\outside.txt" & vbCrLf & "FILE3=../outside.txt")
             server.Files("outside.txt") = "escaped"
             Dim messages As List(Of String)
-            Run(DialogResult.OK, messages)
+            Dim form = Run(DialogResult.OK, messages)
 
-            Assert.Equal(3, messages.Count)
+            Assert.Equal(4, messages.Count)
             Assert.Equal(3, Split(server.Log(), "ERRROR ").Length - 1)
+            Assert.Contains("ERROR The update was not completed", server.Log())
+            Assert.True(form.cmdStart.Enabled)
+            Assert.Equal({"[Versionlist]", "Version=1.0.0"}, File.ReadAllLines(UpdateServer.Folder & "/version.dat"))
             Assert.False(File.Exists(outside))
             Assert.Empty(Directory.GetFiles(UpdateServer.Folder, "*outside*"))
             Assert.False(File.Exists(UpdateServer.Folder & "/gone.txt.new"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckForUpdate_UnreadableLocalVersion_IsReportedAndCanBeTriedAgain()
+        Using server As New UpdateServer(Settings.Replace("RENAME", "YES"), "one")
+            server.Files("update.dat") = UpdateList("1.0.1", "FILE1=a.txt")
+            server.Files("a.txt") = "a"
+            Dim messages As List(Of String)
+            Dim form = Run(DialogResult.OK, messages)
+
+            Assert.Equal(1, messages.Count)
+            Assert.True(form.cmdStart.Enabled)
+            Assert.False(File.Exists(UpdateServer.Folder & "/a.txt.new"))
         End Using
     End Sub
 End Class

@@ -5,9 +5,9 @@ Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Serves the named files on 127.0.0.1 to the form under test and notes, while each body is half
-''' sent, which files the folder holds. Its folder is the test's output folder, where Form1 reads
-''' settings.ini and version.dat and writes what it downloads.
+''' Serves the named files on 127.0.0.1 to the form under test, with a length or chunked, and
+''' notes, while each body is half sent, which files the folder holds. Its folder is the test's
+''' output folder, where Form1 reads settings.ini and version.dat and writes what it downloads.
 ''' </summary>
 Friend Class UpdateServer
     Implements IDisposable
@@ -16,6 +16,7 @@ Friend Class UpdateServer
     Public ReadOnly Url As String
     Public ReadOnly Files As New Dictionary(Of String, String)
     Public ReadOnly Seen As New List(Of String)
+    Public Chunked As Boolean
     Private ReadOnly Listener As New HttpListener
 
     Public Sub New(ByVal settings As String, ByVal localVersion As String)
@@ -51,7 +52,7 @@ Friend Class UpdateServer
             Try
                 If Files.ContainsKey(name) Then
                     Dim body = Encoding.UTF8.GetBytes(Files(name))
-                    context.Response.ContentLength64 = body.Length
+                    If Chunked Then context.Response.SendChunked = True Else context.Response.ContentLength64 = body.Length
                     context.Response.OutputStream.Write(body, 0, 1)
                     context.Response.OutputStream.Flush()
                     Thread.Sleep(200)
