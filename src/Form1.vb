@@ -17,9 +17,9 @@ Partial Public Class Form1
         Dim RemoteFile As HttpWebRequest
         Dim RemoteResponse As HttpWebResponse
         Dim LocalFile As FileStream
-        Dim Stream As Stream
+        Dim RemoteStream As Stream
         Dim tmpfilename As String
-        Dim filename2 As String
+        Dim finalfilename As String
 
         Try
             pProgress.Value = 0
@@ -35,13 +35,13 @@ Partial Public Class Form1
             WriteToLog(Application.StartupPath & "\log.txt", "Downloading " & Filename & "...")
 
             tmpfilename = Filename & Prefix
-            filename2 = tmpfilename
+            finalfilename = tmpfilename
             If Rename = True Then tmpfilename = "Downloading_" & tmpfilename
             LocalFile = New FileStream(Application.StartupPath & "\" & tmpfilename, FileMode.Create)
-            Stream = RemoteFile.GetResponse.GetResponseStream
+            RemoteStream = RemoteFile.GetResponse.GetResponseStream
             pProgress.Maximum = Math.Max(CType(RemoteResponse.ContentLength, Integer), 0)
             Do
-                BytesRead = Stream.Read(Data, 0, 1000)
+                BytesRead = RemoteStream.Read(Data, 0, 1000)
                 LocalFile.Write(Data, 0, BytesRead)
                 If pProgress.Value + BytesRead <= pProgress.Maximum Then
                     pProgress.Value += BytesRead
@@ -54,15 +54,15 @@ Partial Public Class Form1
 
             Loop While Not BytesRead = 0
             pProgress.Value = pProgress.Maximum
-            Stream.Close()
+            RemoteStream.Close()
             LocalFile.Close()
             DownloadFile = True
             WriteToLog(Application.StartupPath & "\log.txt", "Downloaded " & Filename & "...")
-            'rename mylocalfilename.dat to mylocalfilename2.dat
+            'rename tmpfilename to finalfilename
 
             If Rename = True Then
-                File.Delete(Application.StartupPath & "\" & filename2)
-                File.Move(Application.StartupPath & "\" & tmpfilename, Application.StartupPath & "\" & filename2)
+                File.Delete(Application.StartupPath & "\" & finalfilename)
+                File.Move(Application.StartupPath & "\" & tmpfilename, Application.StartupPath & "\" & finalfilename)
             End If
         Catch
             If Not LocalFile Is Nothing Then LocalFile.Close()
@@ -90,8 +90,8 @@ Partial Public Class Form1
         Dim myupdate As Module1.INIFileClass
         Dim version As Module1.INIFileClass
         Dim i As Integer = 1
-        Dim x As Integer
-        Dim Y As Integer
+        Dim currentversion As Integer
+        Dim latestversion As Integer
         Dim failed As Boolean = False
 
         Try
@@ -114,9 +114,9 @@ Partial Public Class Form1
                     If MsgBox("You currently have the latest version of Prilanix WebSurfer." & vbCrLf & "You can continue and Update if anything is currupt", vbYesNo, "Current Version") = MsgBoxResult.No Then End
                 End If
 
-                x = Replace(version.Find("Versionlist", "Version"), ".", "")
-                Y = Replace(myupdate.Find("Versionlist", "Version"), ".", "")
-                If (Y - x) > 1 Then
+                currentversion = Replace(version.Find("Versionlist", "Version"), ".", "")
+                latestversion = Replace(myupdate.Find("Versionlist", "Version"), ".", "")
+                If (latestversion - currentversion) > 1 Then
                     While myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)) > ""
                         StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String))) & " ..."
                         If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)), Prefix, renameuntildownloaded) Then failed = True
