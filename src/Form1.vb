@@ -41,14 +41,14 @@ Partial Public Class Form1
             RemoteStream = RemoteFile.GetResponse.GetResponseStream
             pProgress.Maximum = Math.Max(CType(RemoteResponse.ContentLength, Integer), 0)
             Do
-                BytesRead = RemoteStream.Read(Data, 0, 1000)
+                BytesRead = RemoteStream.Read(Data, 0, Data.Length)
                 LocalFile.Write(Data, 0, BytesRead)
                 If pProgress.Value + BytesRead <= pProgress.Maximum Then
                     pProgress.Value += BytesRead
                 Else
                     pProgress.Value = pProgress.Maximum
                 End If
-                filesizeLabel.Text = "Downloading " & CType(CType(pProgress.Value / 1024, Integer), String) & "kb of " & CType(CType(RemoteResponse.ContentLength / 1024, Integer), String) & "kb"
+                filesizeLabel.Text = "Downloading " & CType(pProgress.Value / 1024, Integer) & "kb of " & CType(RemoteResponse.ContentLength / 1024, Integer) & "kb"
                 Application.DoEvents()
 
 
@@ -117,15 +117,15 @@ Partial Public Class Form1
                 currentversion = Replace(version.Find("Versionlist", "Version"), ".", "")
                 latestversion = Replace(myupdate.Find("Versionlist", "Version"), ".", "")
                 If (latestversion - currentversion) > 1 Then
-                    While myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)) > ""
-                        StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String))) & " ..."
-                        If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE-UPDATE" & CType(i, String)), Prefix, renameuntildownloaded) Then failed = True
+                    While myupdate.Find("UPDATELIST", "FILE-UPDATE" & i) > ""
+                        StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE-UPDATE" & i)) & " ..."
+                        If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE-UPDATE" & i), Prefix, renameuntildownloaded) Then failed = True
                         i += 1
                     End While
                 Else
-                    While myupdate.Find("UPDATELIST", "FILE" & CType(i, String)) > ""
-                        StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE" & CType(i, String))) & " ..."
-                        If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE" & CType(i, String)), Prefix, renameuntildownloaded) Then failed = True
+                    While myupdate.Find("UPDATELIST", "FILE" & i) > ""
+                        StatusLabel.Text = "Downloading  " & GetFilename(myupdate.Find("UPDATELIST", "FILE" & i)) & " ..."
+                        If Not DownloadFile(DownloadURL, pbrPercent, myupdate.Find("UPDATELIST", "FILE" & i), Prefix, renameuntildownloaded) Then failed = True
                         i += 1
                     End While
                 End If

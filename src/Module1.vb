@@ -200,9 +200,8 @@ Module Module1
         End Function
 
         Private Function GetKey(ByVal Key As String) As String
-            Dim tmp As String = Key
             Dim cPos As Integer
-            cPos = InStr(tmp, "=")
+            cPos = InStr(Key, "=")
             If cPos > 0 Then
                 Return Trim(Mid(Key, 1, cPos - 1))
             Else
@@ -211,12 +210,11 @@ Module Module1
         End Function
 
         Private Function GetValue(ByVal Key As String) As String
-            Dim tmp As String = Key
             Dim cPos As Integer
-            cPos = InStr(tmp, "=")
+            cPos = InStr(Key, "=")
             If cPos > 0 Then
                 ' Only the first "=" splits. For "k = a=b", cPos is 3, so the value is "a=b".
-                Return Trim(Mid(Key, cPos + 1, Len(tmp) - cPos))
+                Return Trim(Mid(Key, cPos + 1, Len(Key) - cPos))
             Else
                 Return ""
             End If
